@@ -319,6 +319,11 @@ Public Class GARVEVEL_APP
         send_array.Columns.Add()
         send_array.Columns.Add()
         send_array.Columns.Add()
+        send_array.Columns.Add()
+        send_array.Columns.Add()
+        send_array.Columns.Add()
+        send_array.Columns.Add()
+        send_array.Columns.Add()
 
         DataReceived = False
 
