@@ -14,9 +14,9 @@ Public Class oijdjg
 
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
 
-        ' Disagreeing closes GARVEVEL_APP first and then this dialog, so neither window is left
-        ' open.
-        GARVEVEL_APP.Close()
+        ' Disagreeing closes this dialog and then GARVEVEL_APP, so neither window is left open. The
+        ' main window's close is posted, as a window does not close while a modal dialog is over it.
+        GARVEVEL_APP.BeginInvoke(New MethodInvoker(AddressOf GARVEVEL_APP.Close))
         Me.Close()
 
     End Sub
