@@ -53,8 +53,9 @@ Public Class ProgramTests
                 DialogsSeen.Add(dialog.Text)
                 Click(dialog, QuestionAnswer)
             ElseIf dialog.Text = "Please Select a File" Then
-                Dim fileName = dialog.Controls.OfType(Of ComboBox)().Where(Function(box) box.GetType() Is GetType(ComboBox))
-                fileName.OrderBy(Function(box) box.Top).First().Text = FileToOpen
+                ' The file name box is the upper of the two plain combo boxes ("Look in" is a subclass).
+                dialog.Controls.OfType(Of ComboBox)().Where(Function(box) box.GetType() Is GetType(ComboBox)).
+                    OrderBy(Function(box) box.Top).First().Text = FileToOpen
                 Click(dialog, "Open")
             End If
         Next
