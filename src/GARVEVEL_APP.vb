@@ -843,7 +843,7 @@ Public Class GARVEVEL_APP
 
 
                 TextBox_File.Text = OpenFileDialog1.FileName
-                Dim str As New StreamReader(OpenFileDialog1.FileName)
+                Dim str As New StringReader(File.ReadAllText(OpenFileDialog1.FileName))
 
                 linecount = File.ReadAllLines(OpenFileDialog1.FileName).Length
 
@@ -936,6 +936,7 @@ Public Class GARVEVEL_APP
 
         Catch Ex As Exception
             MsgBox("CAN NOT OPEN THE FILE." & vbCrLf & Ex.Message, vbOKOnly, "ERROR")
+            Button_Flash.Enabled = False
         End Try
 
     End Sub
@@ -1136,7 +1137,7 @@ Public Class GARVEVEL_APP
 
 
                 TextBox_File.Text = OpenFileDialog1.FileName
-                Dim str As New StreamReader(OpenFileDialog1.FileName)
+                Dim str As New StringReader(File.ReadAllText(OpenFileDialog1.FileName))
 
                 linecount = File.ReadAllLines(OpenFileDialog1.FileName).Length
 
@@ -1209,6 +1210,7 @@ Public Class GARVEVEL_APP
 
         Catch Ex As Exception
             MsgBox("CAN NOT OPEN THE FILE." & vbCrLf & Ex.Message, vbOKOnly, "ERROR")
+            Button_Flash.Enabled = False
         End Try
 
     End Sub
