@@ -7,10 +7,6 @@ Imports System.IO.Ports
 Public Class GARVEVEL_APP
 
 
-    ''' <summary>
-    ''' FormClosing passes 6017 and 2099 literally instead of these constants, so a change here must
-    ''' be repeated there.
-    ''' </summary>
     Private Const VendorID1 As Integer = &H1781 '6017
     Private Const ProductID1 As Integer = &H833  '2099
     Private pHandle1 As Integer
@@ -334,7 +330,7 @@ Public Class GARVEVEL_APP
         ' before DisconnectFromHID.
         BufferOut(0) = 0
         BufferOut(1) = &H1F
-        hidWriteEx(6017, 2099, BufferOut(0))
+        hidWriteEx(VendorID1, ProductID1, BufferOut(0))
         TimerSleep(100)
 
         DisconnectFromHID()
