@@ -11,7 +11,7 @@ Public Class GARVEVEL_APP
     Private Const ProductID1 As Integer = &H833  '2099
     Private pHandle1 As Integer
     Dim objMutex As System.Threading.Mutex
-    Dim TempBuffer(64) As Byte
+    Dim TempBuffer(BufferInSize) As Byte
     Const BufferInSize As Integer = 64
     Const BufferOutSize As Integer = 65
     ''' <summary>
