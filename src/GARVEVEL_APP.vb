@@ -869,10 +869,10 @@ Public Class GARVEVEL_APP
                 Next
 
 
-                Dim ijl As Integer
+                Dim send_column As Integer
                 Dim col As Integer
                 Dim pos As Integer
-                ijl = 4
+                send_column = 4
 
                 send_array.Clear()
                 For i = StartLine + 1 To EndLine
@@ -884,12 +884,12 @@ Public Class GARVEVEL_APP
                         r = Integer.Parse(strings.Rows(i)(1), NumberStyles.HexNumber)
                         pos = Integer.Parse(strings.Rows(i)(2), NumberStyles.HexNumber)
 
-                        ' ijl is the next free data column. Each record adds 16, giving 4, 20, 36,
-                        ' 52 and then 68, which starts a new row, so four records make one 64-byte
-                        ' block.
-                        If ijl > 67 Then ijl = 4
+                        ' send_column is the next free data column. Each record adds 16, giving 4,
+                        ' 20, 36, 52 and then 68, which starts a new row, so four records make one
+                        ' 64-byte block.
+                        If send_column > 67 Then send_column = 4
 
-                        If ijl = 4 Then
+                        If send_column = 4 Then
                             send_array.Rows.Add()
                             send_array.Rows(send_array.Rows.Count - 1)(0) = 0
                             send_array.Rows(send_array.Rows.Count - 1)(1) = 0
@@ -905,10 +905,10 @@ Public Class GARVEVEL_APP
 
                         ' This assumes 16 data bytes per record. Columns 4 to 19 are copied
                         ' whatever byte count column 0 gives.
-                        If (ijl <= 67) Then
+                        If (send_column <= 67) Then
                             For col = 4 To 19
-                                send_array.Rows(send_array.Rows.Count - 1)(ijl) = Integer.Parse(strings.Rows(i)(col), NumberStyles.HexNumber)
-                                ijl = ijl + 1
+                                send_array.Rows(send_array.Rows.Count - 1)(send_column) = Integer.Parse(strings.Rows(i)(col), NumberStyles.HexNumber)
+                                send_column = send_column + 1
                             Next
                         End If
                     End If
@@ -1161,7 +1161,7 @@ Public Class GARVEVEL_APP
                 Next
 
 
-                Dim ijl As Integer
+                Dim send_column As Integer
                 Dim pos As Integer
 
                 send_array.Clear()
@@ -1182,8 +1182,8 @@ Public Class GARVEVEL_APP
                             send_array.Rows(send_array.Rows.Count - 1)(j) = &HFF
                         Next
 
-                        For ijl = 4 To 19
-                            send_array.Rows(send_array.Rows.Count - 1)(ijl) = Integer.Parse(strings.Rows(i)(ijl), NumberStyles.HexNumber)
+                        For send_column = 4 To 19
+                            send_array.Rows(send_array.Rows.Count - 1)(send_column) = Integer.Parse(strings.Rows(i)(send_column), NumberStyles.HexNumber)
                         Next
 
                     End If
