@@ -839,7 +839,7 @@ Public Class GARVEVEL_APP
 
 
                 TextBox_File.Text = OpenFileDialog1.FileName
-                Dim str As New StringReader(File.ReadAllText(OpenFileDialog1.FileName))
+                Dim reader As New StringReader(File.ReadAllText(OpenFileDialog1.FileName))
 
                 linecount = File.ReadAllLines(OpenFileDialog1.FileName).Length
 
@@ -854,7 +854,7 @@ Public Class GARVEVEL_APP
                 strings.Clear()
 
                 For i = 0 To linecount - 1
-                    line = str.ReadLine()
+                    line = reader.ReadLine()
                     line = line.Trim().Replace(":", "")
 
                     ' Fields missing from a short line keep the FF they start with.
@@ -1133,7 +1133,7 @@ Public Class GARVEVEL_APP
 
 
                 TextBox_File.Text = OpenFileDialog1.FileName
-                Dim str As New StringReader(File.ReadAllText(OpenFileDialog1.FileName))
+                Dim reader As New StringReader(File.ReadAllText(OpenFileDialog1.FileName))
 
                 linecount = File.ReadAllLines(OpenFileDialog1.FileName).Length
 
@@ -1148,7 +1148,7 @@ Public Class GARVEVEL_APP
                 strings.Clear()
 
                 For i = 0 To linecount - 1
-                    line = str.ReadLine()
+                    line = reader.ReadLine()
                     line = line.Trim().Replace(":", "")
 
                     strings.Rows.Add("FF", "FF", "FF", "FF", "FF", "FF", "FF", "FF", "FF", "FF", "FF", "FF", "FF", "FF", "FF", "FF", "FF", "FF", "FF", "FF", "FF")
